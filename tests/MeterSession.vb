@@ -1,0 +1,96 @@
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' One test's world: a temporary local application data folder, a meter file for the FTD2XX
+''' stand-in (DMS_METER), the shared Device state reset, and a real Main shown on the test's
+''' thread. Message boxes are answered from a timer, and their texts are kept in Boxes.
+''' </summary>
+Public MustInherit Class MeterSession
+    Implements IDisposable
+
+    Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "dms-" & Guid.NewGuid().ToString("N"))
+    Protected ReadOnly MeterPath As String = Path.Combine(Folder, "meter.txt")
+    Protected ReadOnly Boxes As New List(Of String)
+    Protected Form As Main
+    Private Answer As DialogResult = DialogResult.OK
+    Private WithEvents BoxTimer As New Windows.Forms.Timer With {.Interval = 50}
+
+    Protected Sub New()
+        Directory.CreateDirectory(Folder)
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Folder)
+        Environment.SetEnvironmentVariable("DMS_METER", MeterPath)
+        Device.RecordSet.Clear()
+        Device.Connected(False)
+        Device.SetSerialNumber("")
+    End Sub
+
+    Protected ReadOnly Property SettingsFile As String
+        Get
+            Return Path.Combine(Folder, "Datalogger downloader", "Settings.txt")
+        End Get
+    End Property
+
+    ''' <summary> A meter with a 10 bar range and the given memory lines ("ADDRESS=HEX"). </summary>
+    Protected Sub WriteMeter(ParamArray Memory() As String)
+        File.WriteAllLines(MeterPath, {"description=Evnoren Pressure Meter", "serial=12345", "type=DMS 1000L", "range=-1 bar", "overpressure=10 bar"}.Concat(Memory))
+    End Sub
+
+    Protected Function StartMain() As Main
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Form = New Main()
+        Form.Show()
+        BoxTimer.Start()
+        Return Form
+    End Function
+
+    Protected Function StartConnected() As Main
+        StartMain()
+        WaitFor(Function() Form.lv_FAT.Columns(0).Text <> "" AndAlso Form.tssl_NumberOfRecords.Text <> "")
+        Return Form
+    End Function
+
+    ''' <summary> Pumps the message loop until the condition holds; fails after 15 s. </summary>
+    Protected Sub WaitFor(Condition As Func(Of Boolean), Optional Seconds As Integer = 15)
+        Dim Limit As Date = Now.AddSeconds(Seconds)
+        Do Until Condition()
+            If Now > Limit Then Throw New TimeoutException("condition not reached")
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+    End Sub
+
+    Protected Sub Pump(Milliseconds As Integer)
+        Dim Limit As Date = Now.AddMilliseconds(Milliseconds)
+        Do While Now < Limit
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary> The next message boxes are answered with this result. </summary>
+    Protected Sub AnswerBoxes(Result As DialogResult)
+        Answer = Result
+    End Sub
+
+    Private Sub BoxTimer_Tick(sender As Object, e As EventArgs) Handles BoxTimer.Tick
+        For Each Box As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If Not Box.GetType().Name.Contains("MessageBox") Then Continue For
+            Boxes.Add(String.Join(" ", Box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(Box))))
+            Dim Button As Button = Box.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.DialogResult = Answer)
+            If Button Is Nothing Then Box.Close() Else Button.PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BoxTimer.Stop()
+        If Form IsNot Nothing Then Form.Close()
+        Application.DoEvents()
+        Environment.SetEnvironmentVariable("DMS_METER", Nothing)
+        Directory.Delete(Folder, True)
+    End Sub
+
+End Class
