@@ -45,19 +45,18 @@ Module Communication
                 For J As Integer = 1 To NumberOfAttempts
                     ListOfSerialNumbers = Space(64)
                     If FTD2XX.GetDeviceString(I, ListOfSerialNumbers) = 0 Then
-                        ListOfSerialNumbers = Left(ListOfSerialNumbers, 22)
-                        If ListOfSerialNumbers = "Evnoren Pressure Meter" Then
+                        If Left(ListOfSerialNumbers, 22) = "Evnoren Pressure Meter" Then
                             CompanyName = "Evnoren"
                             Index = I
                             Return True
                         End If
-                        ListOfSerialNumbers = Left(ListOfSerialNumbers, 19)
+                        ListOfSerialNumbers = Left(ListOfSerialNumbers, 23)
                         If ListOfSerialNumbers = "CALRALIA Pressure Meter" Then
                             CompanyName = "CALRALIA"
                             Index = I
                             Return True
                         End If
-                        ListOfSerialNumbers = Left(ListOfSerialNumbers, 18)
+                        ListOfSerialNumbers = Left(ListOfSerialNumbers, 21)
                         If ListOfSerialNumbers = "MITEZA Pressure Meter" Then
                             CompanyName = "MITEZA"
                             Index = I
