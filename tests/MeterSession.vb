@@ -11,7 +11,7 @@ Imports System.Threading
 Public MustInherit Class MeterSession
     Implements IDisposable
 
-    Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "dms-" & Guid.NewGuid().ToString("N"))
+    Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "dms_" & Guid.NewGuid().ToString("N"))
     Protected ReadOnly MeterPath As String = Path.Combine(Folder, "meter.txt")
     Protected ReadOnly Boxes As New List(Of String)
     Protected Form As Main
@@ -33,10 +33,32 @@ Public MustInherit Class MeterSession
         End Get
     End Property
 
+    ' A closed MIN/MAX record of three entries in bar (2014-12-16 10:00:00, 000000-000040) and
+    ' an open temperature record of two entries in mbar (2014-12-17 08:48:00, from 000060).
+    Protected Shared ReadOnly TwoRecords() As String = {
+        "7FC000=00 00 00 14 0E 0C 10 0A 00 00 00 00 40 FF FF FF",
+        "7FC010=00 00 60 14 0E 0C 11 08 30 00 FF FF FF FF FF FF",
+        "000000=41 14 0E 0C 10 0A 00 00 96 80 00 00 05 80 00 05 00 00 06 00 00 05 00 00 04 00 00 05 FF FF FF FF",
+        "000020=01 14 0E 0C 10 0A 00 01 96 00 01 00 01 40 00 05 00 00 06 00 00 05 00 00 00 00 00 05 FF FF FF FF",
+        "000040=81 14 0E 0C 10 0A 00 02 95 00 00 00 02 00 00 05 00 00 07 00 00 05 00 00 03 00 00 05 FF FF FF FF",
+        "000060=40 14 0E 0C 11 08 30 00 97 00 00 00 00 10 00 04 00 00 00 00 00 04 00 00 00 00 00 04 FF FF FF FF",
+        "000080=00 14 0E 0C 11 08 30 05 97 40 00 00 00 20 00 04 00 00 00 00 00 04 00 00 00 00 00 04 FF FF FF FF"}
+    ' A third record of one entry (2014-12-18 09:00:00, from 0000A0); it closes the open one.
+    Protected Shared ReadOnly ThirdRecord() As String = {
+        "7FC020=00 00 A0 14 0E 0C 12 09 00 00 FF FF FF FF FF FF",
+        "0000A0=40 14 0E 0C 12 09 00 00 98 00 00 00 01 00 00 05 00 00 00 00 00 05 00 00 00 00 00 05 FF FF FF FF"}
+
+    Protected MeterType As String = "DMS 1000L"
+    Protected Serial As String = "12345"
+
     ''' <summary> A meter with a 10 bar range and the given memory lines ("ADDRESS=HEX"). </summary>
     Protected Sub WriteMeter(ParamArray Memory() As String)
-        File.WriteAllLines(MeterPath, {"description=Evnoren Pressure Meter", "serial=12345", "type=DMS 1000L", "range=-1 bar", "overpressure=10 bar"}.Concat(Memory))
+        File.WriteAllLines(MeterPath, {"description=Evnoren Pressure Meter", "serial=" & Serial, "type=" & MeterType, "range=-1 bar", "overpressure=10 bar"}.Concat(Memory))
     End Sub
+
+    Protected Function Names() As String()
+        Return Form.lv_FAT.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
+    End Function
 
     Protected Function StartMain() As Main
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
@@ -80,8 +102,7 @@ Public MustInherit Class MeterSession
         For Each Box As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not Box.GetType().Name.Contains("MessageBox") Then Continue For
             Boxes.Add(String.Join(" ", Box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(Box))))
-            Dim Button As Button = Box.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.DialogResult = Answer)
-            If Button Is Nothing Then Box.Close() Else Button.PerformClick()
+            Box.DialogResult = Answer
         Next
     End Sub
 
