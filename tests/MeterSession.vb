@@ -16,6 +16,8 @@ Public MustInherit Class MeterSession
     Protected ReadOnly Boxes As New List(Of String)
     Protected Form As Main
     Private Answer As DialogResult = DialogResult.OK
+    ''' <summary> Runs on each dialog before it is answered. </summary>
+    Protected OnDialog As Action(Of Form)
     Private WithEvents BoxTimer As New Windows.Forms.Timer With {.Interval = 50}
 
     Protected Sub New()
@@ -38,9 +40,9 @@ Public MustInherit Class MeterSession
     Protected Shared ReadOnly TwoRecords() As String = {
         "7FC000=00 00 00 14 0E 0C 10 0A 00 00 00 00 40 FF FF FF",
         "7FC010=00 00 60 14 0E 0C 11 08 30 00 FF FF FF FF FF FF",
-        "000000=41 14 0E 0C 10 0A 00 00 96 80 00 00 05 80 00 05 00 00 06 00 00 05 00 00 04 00 00 05 FF FF FF FF",
+        "000000=81 14 0E 0C 10 0A 00 00 96 80 00 00 05 80 00 05 00 00 06 00 00 05 00 00 04 00 00 05 FF FF FF FF",
         "000020=01 14 0E 0C 10 0A 00 01 96 00 01 00 01 40 00 05 00 00 06 00 00 05 00 00 00 00 00 05 FF FF FF FF",
-        "000040=81 14 0E 0C 10 0A 00 02 95 00 00 00 02 00 00 05 00 00 07 00 00 05 00 00 03 00 00 05 FF FF FF FF",
+        "000040=41 14 0E 0C 10 0A 00 02 95 00 00 00 02 00 00 05 00 00 07 00 00 05 00 00 03 00 00 05 FF FF FF FF",
         "000060=40 14 0E 0C 11 08 30 00 97 00 00 00 00 10 00 04 00 00 00 00 00 04 00 00 00 00 00 04 FF FF FF FF",
         "000080=00 14 0E 0C 11 08 30 05 97 40 00 00 00 20 00 04 00 00 00 00 00 04 00 00 00 00 00 04 FF FF FF FF"}
     ' A third record of one entry (2014-12-18 09:00:00, from 0000A0); it closes the open one.
@@ -75,6 +77,25 @@ Public MustInherit Class MeterSession
         Return Form
     End Function
 
+    ''' <summary> A click on a record of the list, as the mouse gives it. </summary>
+    Protected Sub ClickRecord(Index As Integer)
+        Dim Bounds As Drawing.Rectangle = Form.lv_FAT.Items(Index).Bounds
+        Dim Args As New MouseEventArgs(MouseButtons.Left, 1, 20, Bounds.Y + Bounds.Height \ 2, 0)
+        For Each Name As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(Control).GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form.lv_FAT, {Args})
+        Next
+        Pump(100)
+    End Sub
+
+    ''' <summary> Selects the records and loads them; waits for the download to end. </summary>
+    Protected Sub Load(ParamArray Indexes() As Integer)
+        For Each Index As Integer In Indexes
+            Form.lv_FAT.Items(Index).Selected = True
+        Next
+        Form.mmi_Load.PerformClick()
+        WaitFor(Function() Form.mmi_Load.Enabled)
+    End Sub
+
     ''' <summary> Pumps the message loop until the condition holds; fails after 15 s. </summary>
     Protected Sub WaitFor(Condition As Func(Of Boolean), Optional Seconds As Integer = 15)
         Dim Limit As Date = Now.AddSeconds(Seconds)
@@ -100,7 +121,8 @@ Public MustInherit Class MeterSession
 
     Private Sub BoxTimer_Tick(sender As Object, e As EventArgs) Handles BoxTimer.Tick
         For Each Box As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Not Box.GetType().Name.Contains("MessageBox") Then Continue For
+            If TypeOf Box Is Main OrElse Not Box.Visible Then Continue For
+            If OnDialog IsNot Nothing Then OnDialog(Box)
             Boxes.Add(String.Join(" ", Box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(Box))))
             Box.DialogResult = Answer
         Next

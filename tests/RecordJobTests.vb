@@ -1,0 +1,132 @@
+Imports System.Text
+
+Public Class RecordJobTests
+    Inherits MeterSession
+
+    Private ReadOnly DataFolder As String = Path.Combine(Folder, "data")
+
+    ''' <summary> Settings.txt as the program writes it, with the simple view, English and a data folder. </summary>
+    Private Sub WriteSettings(DataPath As String)
+        Directory.CreateDirectory(Path.Combine(Folder, "Datalogger downloader"))
+        File.WriteAllText(SettingsFile, "0" & vbCrLf & "1" & vbCrLf & DataPath, Encoding.Unicode)
+    End Sub
+
+    <Fact>
+    Public Sub LoadDownloadsSelectedRecordsInBackground()
+        WriteMeter(TwoRecords)
+        StartConnected()
+
+        Form.mmi_Load.PerformClick()
+        Assert.StartsWith("There is no record selected.", Boxes.Single())
+        Load(0, 1)
+
+        Assert.Equal({2, 3}, Device.RecordSet.Select(Function(r) r.EntrySet.Count).ToArray())
+        Assert.True(Device.RecordSet.All(Function(r) r.IsLoaded))
+        Assert.True(Form.lv_FAT.Items.Cast(Of ListViewItem).All(Function(i) i.ForeColor = Drawing.SystemColors.WindowText))
+        Assert.Empty(Form.lv_FAT.SelectedItems)
+        Assert.Equal("", Form.tssl_ActionInfo.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ClickShowsRecordInTable()
+        WriteMeter(TwoRecords)
+        StartConnected()
+
+        ClickRecord(1)
+        Assert.True(Form.lv_Record.Visible)
+        Assert.Empty(Form.lv_Record.Items)
+        Assert.Equal("", Form.tsm_Function.Text)
+        Load(1)
+
+        WaitFor(Function() Form.lv_Record.Items.Count = 3)
+        Assert.Equal("Selected function: MIN/MAX", Form.tsm_Function.Text)
+        Assert.Equal("Pressure [bar]", Form.lv_Record.Columns(5).Text)
+        Assert.Equal("MAX [bar]", Form.lv_Record.Columns(7).Text)
+        Assert.Equal(0, Form.lv_Record.Columns(2).Width)
+        Dim First As ListViewItem = Form.lv_Record.Items(0)
+        Assert.Equal({"3", "65", "2014-12-16 10:00:02"}, {First.SubItems(1).Text, First.SubItems(2).Text, First.SubItems(3).Text})
+        Assert.Equal({"21.0", "2.000", "7.000", "3.000"}, {First.SubItems(4), First.SubItems(5), First.SubItems(7), First.SubItems(9)}.Select(Function(s) s.Text.Trim).ToArray())
+        Assert.Equal(Drawing.Color.LightSkyBlue, First.SubItems(2).BackColor)
+        Assert.Equal(Drawing.Color.LightGreen, Form.lv_Record.Items(2).SubItems(10).BackColor)
+        Assert.Equal("-1.250", Form.lv_Record.Items(1).SubItems(5).Text.Trim)
+    End Sub
+
+    <Fact>
+    Public Sub RefreshDownloadsDisplayedNewestRecordAgainWhenItGrew()
+        MeterType = "DMS 1000"
+        WriteMeter(TwoRecords)
+        StartMain()
+        WaitFor(Function() Device.IsConnected)
+        Form.mmi_Refresh.PerformClick()
+        ClickRecord(0)
+        Load(0)
+        WaitFor(Function() Form.lv_Record.Items.Count = 2)
+
+        File.Delete(MeterPath)
+        WaitFor(Function() Not Device.IsConnected)
+        WriteMeter(TwoRecords.Concat({ThirdRecord(1)}).ToArray())
+        WaitFor(Function() Device.IsConnected)
+        Form.mmi_Refresh.PerformClick()
+
+        WaitFor(Function() Form.lv_Record.Items.Count = 3)
+        Assert.Equal("2014-12-18 09:00:00", Form.lv_Record.Items(0).SubItems(3).Text)
+        Assert.Equal(2, Names().Length)
+    End Sub
+
+    <Fact>
+    Public Sub SaveWritesOneCsvPerSelectedRecordIntoDataFolder()
+        Directory.CreateDirectory(DataFolder)
+        WriteSettings(DataFolder)
+        WriteMeter(TwoRecords)
+        StartConnected()
+        Load(1)
+
+        Form.lv_FAT.Items(0).Selected = True
+        Form.lv_FAT.Items(1).Selected = True
+        Form.mmi_Save.PerformClick()
+        WaitFor(Function() Form.mmi_Save.Enabled)
+
+        Dim Files() As String = Directory.GetFiles(DataFolder, "*.CSV").OrderBy(Function(f) f).ToArray()
+        Assert.Equal(2, Files.Length)
+        Assert.Equal({"Date" & vbTab & "Temperature [°C]" & vbTab & "Pressure [bar]" & vbTab & "MAX [bar]" & vbTab & "MIN [bar]",
+                      "2014-12-16 10:00:02" & vbTab & "21.0" & vbTab & "2.000" & vbTab & "7.000" & vbTab & "3.000",
+                      "2014-12-16 10:00:01" & vbTab & "22.0" & vbTab & "-1.250" & vbTab & "6.000" & vbTab & "0.000",
+                      "2014-12-16 10:00:00" & vbTab & "22.5" & vbTab & "5.500" & vbTab & "6.000" & vbTab & "4.000"},
+                     File.ReadAllLines(Files(0), Encoding.Unicode))
+        Assert.Equal("Date" & vbTab & "Temperature [°C]" & vbTab & "Pressure [mbar]", File.ReadAllLines(Files(1), Encoding.Unicode)(0))
+        Assert.Equal(3, File.ReadAllLines(Files(1), Encoding.Unicode).Length)
+        Assert.Empty(Boxes)
+    End Sub
+
+    Private Function AllControls(Parent As Control) As List(Of Control)
+        Dim All As New List(Of Control)
+        For Each Child As Control In Parent.Controls
+            All.Add(Child)
+            All.AddRange(AllControls(Child))
+        Next
+        Return All
+    End Function
+
+    <Fact>
+    Public Sub SaveAsWritesOneRecordToChosenFile()
+        Dim Target As String = Path.Combine(Folder, "chosen.csv")
+        WriteMeter(TwoRecords)
+        StartConnected()
+        ' The file name is typed into the save dialog and its Save button is pressed.
+        OnDialog = Sub(Dialog)
+                       Dim Controls As List(Of Control) = AllControls(Dialog)
+                       Controls.OfType(Of ComboBox).First(Function(c) c.Text.EndsWith(".CSV")).Text = Target
+                       Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                   End Sub
+
+        Form.lv_FAT.Items(1).Selected = True
+        Form.mmi_SaveAs.PerformClick()
+        WaitFor(Function() Form.mmi_SaveAs.Enabled AndAlso File.Exists(Target))
+
+        Dim Lines() As String = File.ReadAllLines(Target, Encoding.Unicode)
+        Assert.Equal(4, Lines.Length)
+        Assert.StartsWith("2014-12-16 10:00:02" & vbTab & "21.0", Lines(1))
+        Assert.True(Device.RecordSet(1).IsLoaded)
+    End Sub
+
+End Class
