@@ -1076,7 +1076,7 @@ Partial Public Class Main
             BwSaveAs = False
             BW.RunWorkerAsync()
         Catch ex As Exception
-            ErrorHandle(CInt(Language.E_Unexpected)) 'Unexpected error has occured!
+            ErrorHandle(9) 'Unexpected error has occured!
             ExceptionHandle(ex)
         End Try
     End Sub
@@ -1254,7 +1254,7 @@ Partial Public Class Main
             BwSaveAs = True
             BW.RunWorkerAsync()
         Catch ex As Exception
-            ErrorHandle(CInt(Language.E_Unexpected)) 'Unexpected error has occured!
+            ErrorHandle(9) 'Unexpected error has occured!
             ExceptionHandle(ex)
         End Try
     End Sub
@@ -1350,8 +1350,8 @@ Partial Public Class Main
     ''' <summary>Change data path.</summary>
     Private Sub tscb_Folder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tscb_Folder.Click
         Try
-            SendMessage(Me.Handle, 295, &H10001, 0)
             FoldersPathUpdate()
+            SendMessage(Me.Handle, 295, &H10001, 0)
         Catch ex As Exception
             ExceptionHandle(ex)
         End Try
