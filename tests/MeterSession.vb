@@ -13,6 +13,7 @@ Public MustInherit Class MeterSession
 
     Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "dms_" & Guid.NewGuid().ToString("N"))
     Protected ReadOnly MeterPath As String = Path.Combine(Folder, "meter.txt")
+    Protected ReadOnly DataFolder As String = Path.Combine(Folder, "data")
     Protected ReadOnly Boxes As New List(Of String)
     Protected Form As Main
     Private Answer As DialogResult = DialogResult.OK
@@ -58,6 +59,12 @@ Public MustInherit Class MeterSession
         File.WriteAllLines(MeterPath, {"description=Evnoren Pressure Meter", "serial=" & Serial, "type=" & MeterType, "range=-1 bar", "overpressure=10 bar"}.Concat(Memory))
     End Sub
 
+    ''' <summary> Settings.txt as the program writes it, with the simple view, English and a data folder. </summary>
+    Protected Sub WriteSettings(DataPath As String)
+        Directory.CreateDirectory(Path.Combine(Folder, "Datalogger downloader"))
+        File.WriteAllText(SettingsFile, "0" & vbCrLf & "1" & vbCrLf & DataPath, Encoding.Unicode)
+    End Sub
+
     Protected Function Names() As String()
         Return Form.lv_FAT.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
     End Function
@@ -79,7 +86,7 @@ Public MustInherit Class MeterSession
 
     ''' <summary> A click on a record of the list, as the mouse gives it. </summary>
     Protected Sub ClickRecord(Index As Integer)
-        Dim Bounds As Drawing.Rectangle = Form.lv_FAT.Items(Index).Bounds
+        Dim Bounds As Rectangle = Form.lv_FAT.Items(Index).Bounds
         Dim Args As New MouseEventArgs(MouseButtons.Left, 1, 20, Bounds.Y + Bounds.Height \ 2, 0)
         For Each Name As String In {"OnMouseDown", "OnMouseUp"}
             GetType(Control).GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form.lv_FAT, {Args})

@@ -1,15 +1,5 @@
-Imports System.Text
-
 Public Class RecordJobTests
     Inherits MeterSession
-
-    Private ReadOnly DataFolder As String = Path.Combine(Folder, "data")
-
-    ''' <summary> Settings.txt as the program writes it, with the simple view, English and a data folder. </summary>
-    Private Sub WriteSettings(DataPath As String)
-        Directory.CreateDirectory(Path.Combine(Folder, "Datalogger downloader"))
-        File.WriteAllText(SettingsFile, "0" & vbCrLf & "1" & vbCrLf & DataPath, Encoding.Unicode)
-    End Sub
 
     <Fact>
     Public Sub LoadDownloadsSelectedRecordsInBackground()
