@@ -96,11 +96,7 @@ Public Class DeviceJobTests
         Assert.Equal({"2014-12-17 08:48:00", "2014-12-16 10:00:00"}, Names())
         Form.lv_FAT.Items(1).Selected = True
 
-        ' The meter is unplugged and comes back with one record more.
-        File.Delete(MeterPath)
-        WaitFor(Function() Not Device.IsConnected)
-        WriteMeter(TwoRecords.Concat(ThirdRecord).ToArray())
-        WaitFor(Function() Device.IsConnected)
+        Replug(TwoRecords.Concat(ThirdRecord).ToArray())
         Form.mmi_Refresh.PerformClick()
 
         Assert.Equal({"2014-12-18 09:00:00", "2014-12-17 08:48:00", "2014-12-16 10:00:00"}, Names())

@@ -65,6 +65,14 @@ Public MustInherit Class MeterSession
         File.WriteAllText(SettingsFile, "0" & vbCrLf & "1" & vbCrLf & DataPath, Encoding.Unicode)
     End Sub
 
+    ''' <summary> The meter is unplugged and comes back holding this memory. </summary>
+    Protected Sub Replug(ParamArray Memory() As String)
+        File.Delete(MeterPath)
+        WaitFor(Function() Not Device.IsConnected)
+        WriteMeter(Memory)
+        WaitFor(Function() Device.IsConnected)
+    End Sub
+
     Protected Function Names() As String()
         Return Form.lv_FAT.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
     End Function

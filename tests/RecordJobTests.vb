@@ -52,10 +52,8 @@ Public Class RecordJobTests
         Load(0)
         WaitFor(Function() Form.lv_Record.Items.Count = 2)
 
-        File.Delete(MeterPath)
-        WaitFor(Function() Not Device.IsConnected)
-        WriteMeter(TwoRecords.Concat({ThirdRecord(1)}).ToArray())
-        WaitFor(Function() Device.IsConnected)
+        ' The open record grows by one entry while the meter is away.
+        Replug(TwoRecords.Concat({ThirdRecord(1)}).ToArray())
         Form.mmi_Refresh.PerformClick()
 
         WaitFor(Function() Form.lv_Record.Items.Count = 3)
