@@ -42,7 +42,7 @@ Module FTD2XX
             Dim Parts() As String = Line.Split(New Char() {"="c}, 2)
             Dim Address As Integer
             If Parts.Length < 2 Then Continue For
-            If Integer.TryParse(Parts(0).Trim, Globalization.NumberStyles.HexNumber, Nothing, Address) Then
+            If IsMemoryLine(Line, Address) Then
                 Dim Data As String = Parts(1).Replace(" ", "").Trim
                 For i As Integer = 0 To Data.Length \ 2 - 1
                     Memory(Address + i) = Convert.ToByte(Data.Substring(i * 2, 2), 16)
@@ -52,6 +52,11 @@ Module FTD2XX
             End If
         Next
     End Sub
+
+    ''' <summary> An "ADDRESS=HEX" line: its name is a hex number. </summary>
+    Private Function IsMemoryLine(Line As String, ByRef Address As Integer) As Boolean
+        Return Integer.TryParse(Line.Split("="c)(0).Trim, Globalization.NumberStyles.HexNumber, Nothing, Address)
+    End Function
 
     Private Function Setting(Name As String) As String
         If Settings.ContainsKey(Name) Then Return Settings(Name)
@@ -63,7 +68,9 @@ Module FTD2XX
         Return &HFF
     End Function
 
-    ''' <summary> The first block of Size bytes from Start on that reads all FF. </summary>
+    ''' <summary> The first block of Size bytes from Start on that reads all FF; the record
+    ''' table's last block lies just below the first free one from FatStart, and the data
+    ''' address is the first free entry slot from 0. </summary>
     Private Function FirstFree(Start As Integer, Size As Integer, Limit As Integer) As Integer
         Dim Address As Integer = Start
         Do While Address < Limit
@@ -126,8 +133,7 @@ Module FTD2XX
     Private Sub EraseMemory()
         Dim Kept As New List(Of String)
         For Each Line As String In IO.File.ReadAllLines(MeterFile())
-            Dim Address As Integer
-            If Not Integer.TryParse(Line.Split("="c)(0).Trim, Globalization.NumberStyles.HexNumber, Nothing, Address) Then Kept.Add(Line)
+            If Not IsMemoryLine(Line, Nothing) Then Kept.Add(Line)
         Next
         IO.File.WriteAllLines(MeterFile(), Kept)
         Memory.Clear()
@@ -142,7 +148,7 @@ Module FTD2XX
     Public Function GetDeviceString(Index As Integer, ByRef Description As String) As Integer
         If Index <> 0 OrElse Not Present() Then Return FT_DEVICE_NOT_FOUND
         ReadMeter()
-        Description = Left(Setting("description") & ChrW(0) & Description, Math.Max(Len(Description), Setting("description").Length + 1))
+        Description = Setting("description") & ChrW(0) & Mid(Description, Setting("description").Length + 2)
         Return FT_OK
     End Function
 
@@ -191,23 +197,21 @@ Module FTD2XX
 
     ''' <summary> Takes a command and queues the meter's reply. </summary>
     Public Function WriteString(Handle As Integer, Command As String, ByRef BytesWritten As Integer) As Integer
-        Dim LastFatBlock, DataAddress, Address As Integer
+        Dim Address As Integer
 
         If Not Answering(Handle) Then Return FT_IO_ERROR
-        LastFatBlock = FirstFree(FatStart, 16, &H800000) - 16
-        DataAddress = FirstFree(0, 32, FatStart)
         Select Case Left(Command, 4)
             Case ">**?"
                 Reply("!#")
             Case ">**R"
                 Reply(Register(Convert.ToInt32(Command.Substring(4), 16)) & "#")
             Case ">**a"
-                Reply("7" & (LastFatBlock - &H700000).ToString("X5") & DataAddress.ToString("X6"))
+                Reply("7" & (FirstFree(FatStart, 16, &H800000) - 16 - &H700000).ToString("X5") & FirstFree(0, 32, FatStart).ToString("X6"))
             Case ">**f"
-                Reply(FatStart, LastFatBlock + 16 - FatStart)
+                Reply(FatStart, FirstFree(FatStart, 16, &H800000) - FatStart)
             Case ">**d"
                 Address = Convert.ToInt32(Command.Substring(4, 6), 16)
-                Reply(Address, Math.Min(Math.Max(DataAddress - Address, 0), MaxTransfer))
+                Reply(Address, Math.Min(Math.Max(FirstFree(0, 32, FatStart) - Address, 0), MaxTransfer))
             Case ">**e"
                 EraseMemory()
         End Select
