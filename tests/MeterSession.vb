@@ -92,14 +92,18 @@ Public MustInherit Class MeterSession
         Return Form
     End Function
 
-    ''' <summary> A click on a record of the list, as the mouse gives it. </summary>
-    Protected Sub ClickRecord(Index As Integer)
+    ''' <summary> Mouse events on a record of the list, as the mouse gives them. </summary>
+    Protected Sub MouseOnRecord(Index As Integer, ParamArray Events() As String)
         Dim Bounds As Rectangle = Form.lv_FAT.Items(Index).Bounds
         Dim Args As New MouseEventArgs(MouseButtons.Left, 1, 20, Bounds.Y + Bounds.Height \ 2, 0)
-        For Each Name As String In {"OnMouseDown", "OnMouseUp"}
+        For Each Name As String In Events
             GetType(Control).GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form.lv_FAT, {Args})
         Next
         Pump(100)
+    End Sub
+
+    Protected Sub ClickRecord(Index As Integer)
+        MouseOnRecord(Index, "OnMouseDown", "OnMouseUp")
     End Sub
 
     ''' <summary> Selects the records and loads them; waits for the download to end. </summary>

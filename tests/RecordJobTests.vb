@@ -62,12 +62,12 @@ Public Class RecordJobTests
     End Sub
 
     <Fact>
-    Public Sub SaveWritesOneCsvPerSelectedRecordIntoDataFolder()
+    Public Sub SaveAsksForDataFolderThenWritesOneCsvPerSelectedRecord()
         Directory.CreateDirectory(DataFolder)
-        WriteSettings(DataFolder)
         WriteMeter(TwoRecords)
         StartConnected()
         Load(1)
+        OnDialog = Sub(Dialog) Form.fbd_Data.SelectedPath = DataFolder
 
         Form.lv_FAT.Items(0).Selected = True
         Form.lv_FAT.Items(1).Selected = True
@@ -83,7 +83,8 @@ Public Class RecordJobTests
                      File.ReadAllLines(Files(0), Encoding.Unicode))
         Assert.Equal("Date" & vbTab & "Temperature [°C]" & vbTab & "Pressure [mbar]", File.ReadAllLines(Files(1), Encoding.Unicode)(0))
         Assert.Equal(3, File.ReadAllLines(Files(1), Encoding.Unicode).Length)
-        Assert.Empty(Boxes)
+        Assert.Single(Boxes)
+        Assert.Equal(DataFolder, File.ReadAllLines(SettingsFile, Encoding.Unicode)(2))
     End Sub
 
     Private Function AllControls(Parent As Control) As List(Of Control)

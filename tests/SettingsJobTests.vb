@@ -91,7 +91,7 @@ Public Class SettingsJobTests
     End Sub
 
     <Fact>
-    Public Sub HeaderClickSelectsAllThenNone()
+    Public Sub HeaderClickSelectsAllThenNoneAndDragSelectsRange()
         WriteMeter(TwoRecords)
         StartConnected()
         Dim OnColumnClick As MethodInfo = GetType(ListView).GetMethod("OnColumnClick", BindingFlags.Instance Or BindingFlags.NonPublic)
@@ -100,6 +100,11 @@ Public Class SettingsJobTests
         Assert.Equal(2, Form.lv_FAT.SelectedItems.Count)
         OnColumnClick.Invoke(Form.lv_FAT, {New ColumnClickEventArgs(0)})
         Assert.Empty(Form.lv_FAT.SelectedItems)
+
+        ' Dragging from the first record to the second selects both.
+        MouseOnRecord(0, "OnMouseDown")
+        MouseOnRecord(1, "OnMouseMove", "OnMouseUp")
+        Assert.Equal(2, Form.lv_FAT.SelectedItems.Count)
     End Sub
 
     <Fact>
