@@ -6,7 +6,7 @@ Imports System.Threading
 ''' <summary>
 ''' One test's world: a temporary local application data folder, a meter file for the FTD2XX
 ''' stand-in (DMS_METER), the shared Device state reset, and a real Main shown on the test's
-''' thread. Message boxes are answered from a timer, and their texts are kept in Boxes.
+''' thread. Dialogs are answered from a timer, and their texts are kept in Boxes.
 ''' </summary>
 Public MustInherit Class MeterSession
     Implements IDisposable
