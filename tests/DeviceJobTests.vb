@@ -88,11 +88,7 @@ Public Class DeviceJobTests
 
     <Fact>
     Public Sub RefreshPutsNewRecordsOnTopAndKeepsSelection()
-        MeterType = "DMS 1000"
-        WriteMeter(TwoRecords)
-        StartMain()
-        WaitFor(Function() Device.IsConnected)
-        Form.mmi_Refresh.PerformClick()
+        StartAndRefresh()
         Assert.Equal({"2014-12-17 08:48:00", "2014-12-16 10:00:00"}, Names())
         Form.lv_FAT.Items(1).Selected = True
 

@@ -115,6 +115,15 @@ Public MustInherit Class MeterSession
         WaitFor(Function() Form.mmi_Load.Enabled)
     End Sub
 
+    ''' <summary> A meter whose type does not end in "L", whose records Refresh lists. </summary>
+    Protected Sub StartAndRefresh()
+        MeterType = "DMS 1000"
+        WriteMeter(TwoRecords)
+        StartMain()
+        WaitFor(Function() Device.IsConnected)
+        Form.mmi_Refresh.PerformClick()
+    End Sub
+
     ''' <summary> Pumps the message loop until the condition holds; fails after 15 s. </summary>
     Protected Sub WaitFor(Condition As Func(Of Boolean), Optional Seconds As Integer = 15)
         Dim Limit As Date = Now.AddSeconds(Seconds)

@@ -43,11 +43,7 @@ Public Class RecordJobTests
 
     <Fact>
     Public Sub RefreshDownloadsDisplayedNewestRecordAgainWhenItGrew()
-        MeterType = "DMS 1000"
-        WriteMeter(TwoRecords)
-        StartMain()
-        WaitFor(Function() Device.IsConnected)
-        Form.mmi_Refresh.PerformClick()
+        StartAndRefresh()
         ClickRecord(0)
         Load(0)
         WaitFor(Function() Form.lv_Record.Items.Count = 2)
