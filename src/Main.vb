@@ -1660,6 +1660,7 @@ Partial Public Class Main
                     Loop Until Buffer.Length < 32768
                 Else
                     'other records
+                    RecordSet(Index).EntrySet.Clear()
                     BwItemsToLoad = RecordSet(Index).NumberOfEntries
                     BW.ReportProgress(0, True)
                     LoadedEntries = 0

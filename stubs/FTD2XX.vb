@@ -5,8 +5,9 @@ Option Explicit On
 ''' The meter is the text file named by the environment variable DMS_METER, with the lines
 ''' description=, serial=, type=, range=, overpressure= and any number of ADDRESS=HEX lines
 ''' holding the bytes stored from that hex address on. Memory not written reads FF. Without the
-''' variable or the file there is no device. The file is read when the device is opened, and
-''' once it is gone the open device stops answering. Every call returns 0 for success.
+''' variable or the file there is no device. The file is the meter's memory at every moment: it
+''' is read again for each command, and once it is gone the open device stops answering. Every
+''' call returns 0 for success.
 ''' </summary>
 Module FTD2XX
 
@@ -200,6 +201,7 @@ Module FTD2XX
         Dim Address As Integer
 
         If Not Answering(Handle) Then Return FT_IO_ERROR
+        ReadMeter()
         Select Case Left(Command, 4)
             Case ">**?"
                 Reply("!#")

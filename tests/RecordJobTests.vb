@@ -41,20 +41,29 @@ Public Class RecordJobTests
         Assert.Equal("-1.250", Form.lv_Record.Items(1).SubItems(5).Text.Trim)
     End Sub
 
-    <Fact>
-    Public Sub RefreshDownloadsDisplayedNewestRecordAgainWhenItGrew()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub RefreshDownloadsDisplayedNewestRecordAgainWhenItGrew(NewRecord As Boolean)
         StartAndRefresh()
         ClickRecord(0)
         Load(0)
         WaitFor(Function() Form.lv_Record.Items.Count = 2)
+        Form.lv_FAT.Items(1).Selected = True
 
-        ' The open record grows by one entry while the meter is away.
-        Replug(TwoRecords.Concat({ThirdRecord(1)}).ToArray())
+        ' While the meter stays attached, the open record grows by one entry, and a new record may follow it.
+        Dim Logged As String = ThirdRecord(1).Substring(6)
+        WriteMeter(TwoRecords.Concat({"0000A0" & Logged}).Concat(If(NewRecord, {"7FC020=00 00 C0 14 0E 0C 12 09 00 00 FF FF FF FF FF FF", "0000C0" & Logged}, {})).ToArray())
         Form.mmi_Refresh.PerformClick()
 
-        WaitFor(Function() Form.lv_Record.Items.Count = 3)
+        Dim Shown As Integer = If(NewRecord, 1, 0)
+        WaitFor(Function() Form.mmi_Load.Enabled AndAlso Form.lv_Record.Items.Count >= 3)
+        Pump(300)
+        Assert.Equal(3, Device.RecordSet(Shown).EntrySet.Count)
+        Assert.Equal(3, Form.lv_Record.Items.Count)
         Assert.Equal("2014-12-18 09:00:00", Form.lv_Record.Items(0).SubItems(3).Text)
-        Assert.Equal(2, Names().Length)
+        Assert.Equal(2 + Shown, Names().Length)
+        Assert.Equal({Shown + 1}, Form.lv_FAT.SelectedIndices.Cast(Of Integer).ToArray())
     End Sub
 
     <Fact>
