@@ -473,20 +473,20 @@ Partial Public Class Main
     ''' <param name="path">Path to format.</param>
     ''' <returns>Formated path.</returns>
     Private Function FormatPath(ByVal path As String) As String
-        ' Longer paths keep the start up to a backslash and the last two folder names. For
+        ' Longer paths keep the start up to a separator and the last two folder names. For
         ' example, "C:\aaaaaaaaaa\bbbbbbbbbb\cccccccccc\dddddddddd\eeee" (51 characters) becomes
         ' "C:\aaaaaaaaaa\bbbbbbbbbb\...\dddddddddd\eeee" (44).
         If path.Length <= 47 Then
             Return path
         Else
-            Dim TotalBackslashes As Integer = CountCharacter(path, "\"c)
+            Dim TotalBackslashes As Integer = CountCharacter(path, IO.Path.DirectorySeparatorChar)
             ' GetNthIndex counts from 1, so TotalBackslashes - 1 finds the second-to-last
-            ' backslash, and LastWord holds the last two segments.
-            Dim LastIndex As Integer = GetNthIndex(path, "\"c, TotalBackslashes - 1)
+            ' separator, and LastWord holds the last two segments.
+            Dim LastIndex As Integer = GetNthIndex(path, IO.Path.DirectorySeparatorChar, TotalBackslashes - 1)
             Dim LastWord As String = path.Substring(LastIndex, path.Length - LastIndex)
             Dim ClosestIndex As Integer
             For i As Integer = 1 To TotalBackslashes
-                Dim CurrentIndex As Integer = GetNthIndex(path, "\"c, i)
+                Dim CurrentIndex As Integer = GetNthIndex(path, IO.Path.DirectorySeparatorChar, i)
                 ' The kept start plus the tail stays at or below 46, so the result is at most 50
                 ' characters. If the tail alone is longer, only the first character is kept before
                 ' "...".
@@ -1109,6 +1109,7 @@ Partial Public Class Main
                     Else
                         DataPath = fbd_Data.SelectedPath
                         ConfigSave()
+                        UpdatePath()
                     End If
                 Else
                     Exit Sub

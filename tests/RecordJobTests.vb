@@ -90,6 +90,7 @@ Public Class RecordJobTests
         Assert.Equal(3, File.ReadAllLines(Files(1), Encoding.Unicode).Length)
         Assert.Single(Boxes)
         Assert.Equal(DataFolder, File.ReadAllLines(SettingsFile, Encoding.Unicode)(2))
+        Assert.Equal(DataFolder, Form.tscb_Folder.Items(0))
     End Sub
 
     Private Function AllControls(Parent As Control) As List(Of Control)

@@ -77,9 +77,11 @@ Public Class SettingsJobTests
 
     <Fact>
     Public Sub DataFolderIsShownShortenedAndStored()
-        WriteSettings("C:\aaaaaaaaaa\bbbbbbbbbb\cccccccccc\dddddddddd\eeee")
+        Dim Separator As String = Path.DirectorySeparatorChar
+        WriteSettings(String.Join(Separator, {"", "aaaaaaaaaa", "bbbbbbbbbb", "cccccccccc", "dddddddddd", "eeee"}))
         StartMain()
-        Assert.Equal("C:\aaaaaaaaaa\bbbbbbbbbb\...\dddddddddd\eeee", Form.tscb_Folder.Items(0))
+        Assert.Equal(String.Join(Separator, {"", "aaaaaaaaaa", "bbbbbbbbbb", "...", "dddddddddd", "eeee"}), Form.tscb_Folder.Items(0))
+        Assert.StartsWith("Datalogger downloader", Form.Text)
 
         Directory.CreateDirectory(DataFolder)
         OnDialog = Sub(Dialog) Form.fbd_Data.SelectedPath = DataFolder
