@@ -137,7 +137,6 @@ Module FTD2XX
             If Not IsMemoryLine(Line, Nothing) Then Kept.Add(Line)
         Next
         IO.File.WriteAllLines(MeterFile(), Kept)
-        Memory.Clear()
     End Sub
 
     Public Function GetNumberOfDevices(ByRef Number As Integer) As Integer
@@ -155,7 +154,6 @@ Module FTD2XX
 
     Public Function OpenByIndex(Index As Integer, ByRef Handle As Integer) As Integer
         If Index <> 0 OrElse Not Present() Then Return FT_DEVICE_NOT_FOUND
-        ReadMeter()
         Queue.Clear()
         OpenHandle = 1
         Handle = OpenHandle
