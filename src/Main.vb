@@ -1148,8 +1148,8 @@ Partial Public Class Main
                 Else
                     'Record is already loaded
                     Rec_Path = Replace(DataPath & "\" & RecordSet(SelectedRecord.Index).Name & ".CSV", ":", "-")
-                    'network path doesn't support ':' char
-                    If DataPath.Substring(0, 2) <> "\\" Then
+                    'only a drive letter keeps its ':' (network paths don't support it)
+                    If DataPath.Substring(1, 1) = ":" Then
                         Rec_Path = Replace(Rec_Path, "-", ":", 1, 1)
                     End If
                     If Not File.Exists(Rec_Path) Then
@@ -1697,8 +1697,8 @@ Partial Public Class Main
                 If BwSave Then
                     'save file
                     BwPath = Replace(DataPath & "\" & RecordSet(Index).Name & ".CSV", ":", "-")
-                    'network path doesn't support ':' char
-                    If DataPath.Substring(0, 2) <> "\\" Then
+                    'only a drive letter keeps its ':' (network paths don't support it)
+                    If DataPath.Substring(1, 1) = ":" Then
                         BwPath = Replace(BwPath, "-", ":", 1, 1)
                     End If
                     If Not File.Exists(BwPath) Then

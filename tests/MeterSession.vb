@@ -11,9 +11,9 @@ Imports System.Threading
 Public MustInherit Class MeterSession
     Implements IDisposable
 
-    Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "dms_" & Guid.NewGuid().ToString("N"))
+    Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "dms_" & Guid.NewGuid().ToString("N").Substring(0, 12))
     Protected ReadOnly MeterPath As String = Path.Combine(Folder, "meter.txt")
-    Protected ReadOnly DataFolder As String = Path.Combine(Folder, "data")
+    Protected ReadOnly DataFolder As String = Path.Combine(Folder, "measured-data")
     Protected ReadOnly Boxes As New List(Of String)
     Protected Form As Main
     Private Answer As DialogResult = DialogResult.OK
