@@ -149,7 +149,9 @@ Friend Module Device
                 UnitMultiplier = 1000000
             Case "BAR", "BARA", "ABAR"
                 UnitMultiplier = 100000
-            Case "ATM", "ATMA", "AATM", "KG/CM2", "KG/CM2A", "AKG/CM2"
+            Case "ATM", "ATMA", "AATM"
+                UnitMultiplier = 101325
+            Case "KG/CM2", "KG/CM2A", "AKG/CM2"
                 UnitMultiplier = 98066
             Case "MMH2O", "MMH2OA", "AMMH2O"
                 UnitMultiplier = 9.8066
@@ -181,7 +183,7 @@ Friend Module Device
         Dim portions As Integer
 
         If (RecordSet.Count >= (X.Count / 16)) Then
-            If RecordSet(0).StopAddress = "FFFFFF" Then
+            If RecordSet.Count > 0 AndAlso RecordSet(0).StopAddress = "FFFFFF" Then
                 RecordSet.Item(0).SetNumberOfEntries(DataAddress)
             End If
         Else

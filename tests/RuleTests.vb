@@ -31,6 +31,7 @@ Public Class RuleTests
     <Theory>
     <InlineData("aPSI", 6894.8)>
     <InlineData("kg/cm2A", 98066)>
+    <InlineData("atm", 101325)>
     <InlineData("MMH2O", 9.8066)>
     <InlineData("Pa", 1)>
     <InlineData("inH2O", 1)>
@@ -42,6 +43,8 @@ Public Class RuleTests
     Public Sub LoadRecordsClosesOlderOpenRecordAndRecountsNewestOne()
         Dim Fat() As Byte = HexBytes("00 00 00 14 0E 0C 10 0A 00 00 FF FF FF FF FF FF 00 00 60 14 0E 0C 11 08 30 00 FF FF FF FF FF FF")
         Device.RecordSet.Clear()
+        Device.LoadRecords(New Byte() {})
+        Assert.Empty(Device.RecordSet)
         Device.SetAddress("7FC0100000A0")
         Device.LoadRecords(Fat)
 
