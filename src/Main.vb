@@ -512,9 +512,9 @@ Partial Public Class Main
                 Case 1
                     ' In the simple view, the header units for functions 1 to 3 come from the
                     ' first entry, so a header for these functions needs at least one entry.
-                    stra.AppendLine(vbTab & Language.H_Max & " [" & rec.EntrySet(0).Unit & "]" & vbTab & Language.H_Min & " [" & rec.EntrySet(0).Unit & "]")
+                    stra.AppendLine(vbTab & Language.H_Max & " [" & rec.EntrySet(0).Unit1 & "]" & vbTab & Language.H_Min & " [" & rec.EntrySet(0).Unit2 & "]")
                 Case 2
-                    stra.AppendLine(vbTab & Language.H_Leakage & " [" & rec.EntrySet(0).Unit & "]")
+                    stra.AppendLine(vbTab & Language.H_Leakage & " [" & rec.EntrySet(0).Unit1 & "]")
                 Case 3
                     stra.AppendLine(vbTab & Language.H_Speed & " [" & rec.EntrySet(0).Unit1 & "]" & vbTab & Language.H_Flow & " [" & rec.EntrySet(0).Unit2 & "]")
                 Case Else
@@ -986,8 +986,9 @@ Partial Public Class Main
                 Exit Sub
             End If
 
+            DisplayedRecord = 1603
             lv_FAT.Items.Clear()
-            lv_Record.Clear()
+            lv_Record.Items.Clear()
             RecordSet.Clear()
             mmi_Record.Enabled = False
         Catch ex As Exception

@@ -108,6 +108,7 @@ Public Class DeviceJobTests
     Public Sub EraseMemoryAsksThenClearsMeterAndLists(Answer As DialogResult)
         WriteMeter(TwoRecords)
         StartConnected()
+        ClickRecord(1)
 
         AnswerBoxes(Answer)
         Form.mmi_EraseMemory.PerformClick()
@@ -120,6 +121,14 @@ Public Class DeviceJobTests
             Form.mmi_Refresh.PerformClick()
             Assert.Empty(Names())
             Assert.Equal("Number of records: 0/1024", Form.tssl_NumberOfRecords.Text)
+            ' Records logged after the erase are shown in the table with its columns.
+            WriteMeter(TwoRecords)
+            Form.mmi_Refresh.PerformClick()
+            ClickRecord(1)
+            Load(1)
+            WaitFor(Function() Form.lv_Record.Items.Count = 3)
+            Assert.Equal("Pressure [bar]", Form.lv_Record.Columns(5).Text)
+            Assert.Equal(11, Form.lv_Record.Columns.Count)
         Else
             Assert.Equal(2, Names().Length)
             Assert.Equal(12, File.ReadAllLines(MeterPath).Length)

@@ -69,7 +69,8 @@ Public Class RecordJobTests
     <Fact>
     Public Sub SaveAsksForDataFolderThenWritesOneCsvPerSelectedRecord()
         Directory.CreateDirectory(DataFolder)
-        WriteMeter(TwoRecords)
+        ' The MIN/MAX record's newest entry gives MAX in mbar and MIN in Pa.
+        WriteMeter(TwoRecords.Select(Function(l) l.Replace("07 00 00 05 00 00 03 00 00 05", "07 00 00 04 00 00 03 00 00 00")).ToArray())
         StartConnected()
         Load(1)
         OnDialog = Sub(Dialog) Form.fbd_Data.SelectedPath = DataFolder
@@ -81,7 +82,7 @@ Public Class RecordJobTests
 
         Dim Files() As String = Directory.GetFiles(DataFolder, "*.CSV").OrderBy(Function(f) f).ToArray()
         Assert.Equal(2, Files.Length)
-        Assert.Equal({"Date" & vbTab & "Temperature [°C]" & vbTab & "Pressure [bar]" & vbTab & "MAX [bar]" & vbTab & "MIN [bar]",
+        Assert.Equal({"Date" & vbTab & "Temperature [°C]" & vbTab & "Pressure [bar]" & vbTab & "MAX [mbar]" & vbTab & "MIN [Pa]",
                       "2014-12-16 10:00:02" & vbTab & "21.0" & vbTab & "2.000" & vbTab & "7.000" & vbTab & "3.000",
                       "2014-12-16 10:00:01" & vbTab & "22.0" & vbTab & "-1.250" & vbTab & "6.000" & vbTab & "0.000",
                       "2014-12-16 10:00:00" & vbTab & "22.5" & vbTab & "5.500" & vbTab & "6.000" & vbTab & "4.000"},
