@@ -747,7 +747,7 @@ Partial Public Class Main
             End If
 
             If Alpha <> 0 Then
-                ' Pens and brushes created here are not disposed in this method.
+                ' The pen and the brush created here are disposed once drawn.
                 Dim BorderPen As New Pen(Color.FromArgb(Alpha, Color.SkyBlue.R, Color.SkyBlue.G, Color.SkyBlue.B))
                 ' The gradient runs from a fifth to two thirds of Alpha. At 255 that is 51 to 170,
                 ' and at 170 it is 34 to 113.
@@ -755,6 +755,8 @@ Partial Public Class Main
                 GradientBrush.WrapMode = Drawing2D.WrapMode.Tile
                 e.Graphics.FillRectangle(GradientBrush, GradientRect)
                 DrawRoundRect(e.Graphics, BorderPen, BorderRect, 3)
+                BorderPen.Dispose()
+                GradientBrush.Dispose()
             End If
 
             e.Graphics.DrawImage(il_FAT.Images(e.Item.ImageIndex), e.Item.Bounds.X + 25, e.Item.Bounds.Y)
@@ -768,6 +770,7 @@ Partial Public Class Main
             Else
                 e.Graphics.DrawString(e.Item.Text, e.Item.Font, Brushes.Gray, TextRect, TextFormat)
             End If
+            TextFormat.Dispose()
         Catch ex As Exception
             ExceptionHandle(ex)
         End Try
@@ -1156,9 +1159,9 @@ Partial Public Class Main
                     If Not File.Exists(Rec_Path) Then
                         File.Create(Rec_Path).Dispose()
                     End If
-                    Dim SW As New StreamWriter(Rec_Path, False, Encoding.Unicode)
-                    SW.Write(Create_string(SelectedRecord.Index))
-                    SW.Close()
+                    Using SW As New StreamWriter(Rec_Path, False, Encoding.Unicode)
+                        SW.Write(Create_string(SelectedRecord.Index))
+                    End Using
 
                     lv_FAT.Items(SelectedRecord.Index).Selected = False
                 End If
@@ -1239,9 +1242,9 @@ Partial Public Class Main
                     File.Create(BwPath).Dispose()
                 End If
 
-                Dim SW As New StreamWriter(BwPath, False, Encoding.Unicode)
-                SW.Write(Create_string(B))
-                SW.Close()
+                Using SW As New StreamWriter(BwPath, False, Encoding.Unicode)
+                    SW.Write(Create_string(B))
+                End Using
 
                 lv_FAT.Items(B).Selected = False
             End If
@@ -1705,18 +1708,18 @@ Partial Public Class Main
                     If Not File.Exists(BwPath) Then
                         File.Create(BwPath).Dispose()
                     End If
-                    Dim SW As New StreamWriter(BwPath, False, Encoding.Unicode)
-                    SW.Write(Create_string(Index))
-                    SW.Close()
+                    Using SW As New StreamWriter(BwPath, False, Encoding.Unicode)
+                        SW.Write(Create_string(Index))
+                    End Using
                 End If
                 If BwSaveAs Then
                     If Not File.Exists(BwPath) Then
                         File.Create(BwPath).Dispose()
                     End If
 
-                    Dim SW As New StreamWriter(BwPath, False, Encoding.Unicode)
-                    SW.Write(Create_string(Index))
-                    SW.Close()
+                    Using SW As New StreamWriter(BwPath, False, Encoding.Unicode)
+                        SW.Write(Create_string(Index))
+                    End Using
                 End If
             Next
         Catch ex As Exception
@@ -1944,7 +1947,7 @@ Partial Public Class Main
             If SerialNumber = SN Or SerialNumber = "" Then
                 EnableControls(True)
                 EnableWindow(True)
-            ElseIf MsgBox(Language.N_DifferentDevice, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2) = MsgBoxResult.Yes Then
+            ElseIf MsgBox(Language.N_DifferentDevice, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.DefaultButton2) = MsgBoxResult.Yes Then
                 DisplayedRecord = 1603
                 RecordSet.Clear()
                 lv_Record.Items.Clear()
