@@ -922,7 +922,7 @@ Partial Public Class Main
             ' With no records yet, the FAT is read without any selection to restore.
             If RecordSet.Count = 0 Then
                 If Not ReadFat() Then
-                    ErrorHandle(6) 'Reading of FAT error
+                    ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                 End If
                 Exit Try
             End If
@@ -943,7 +943,7 @@ Partial Public Class Main
             ' to items 2..4.
             Colapse = -lv_FAT.Items.Count
             If Not ReadFat() Then
-                ErrorHandle(6) 'Reading of FAT error
+                ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                 Exit Try
             End If
             Colapse += lv_FAT.Items.Count
@@ -985,7 +985,7 @@ Partial Public Class Main
             End If
 
             If Not Communication.Delete() Then
-                ErrorHandle(9) '***Unexpected error has occured.
+                ErrorHandle(UNKNOWN) '***Unexpected error has occured.
                 Exit Sub
             End If
 
@@ -1022,11 +1022,11 @@ Partial Public Class Main
 
         Try
             If lv_FAT.SelectedItems.Count = 0 Then
-                ErrorHandle(2) 'Any record is selected
+                ErrorHandle(NO_RECORDS_LOAD) 'Any record is selected
                 Exit Sub
             End If
             If Not IsConnected Then
-                ErrorHandle(1) 'Device is not connected
+                ErrorHandle(NO_DEVICE) 'Device is not connected
                 Exit Sub
             End If
             ' When the first record's stop address reads FFFFFF, the FAT is read again first. The
@@ -1041,7 +1041,7 @@ Partial Public Class Main
                 End While
 
                 If Not ReadFat() Then
-                    ErrorHandle(6) 'Reading of FAT error
+                    ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                     Exit Sub
                 End If
 
@@ -1080,7 +1080,7 @@ Partial Public Class Main
             BwSaveAs = False
             BW.RunWorkerAsync()
         Catch ex As Exception
-            ErrorHandle(9) 'Unexpected error has occured!
+            ErrorHandle(UNKNOWN) 'Unexpected error has occured!
             ExceptionHandle(ex)
         End Try
     End Sub
@@ -1098,17 +1098,17 @@ Partial Public Class Main
 
         Try
             If lv_FAT.SelectedItems.Count = 0 Then
-                ErrorHandle(3) ' Any record is selected
+                ErrorHandle(NO_RECORDS_SAVE) ' Any record is selected
                 Exit Sub
             End If
             If Not IsConnected Then
-                ErrorHandle(1) 'Device is not connected
+                ErrorHandle(NO_DEVICE) 'Device is not connected
                 Exit Sub
             End If
             If DataPath = "" Then
                 If fbd_Data.ShowDialog() = Windows.Forms.DialogResult.OK Then
                     If fbd_Data.SelectedPath = "" Then
-                        ErrorHandle(8) 'No directory was selected. Operation aborted!
+                        ErrorHandle(NO_PATH) 'No directory was selected. Operation aborted!
                         Exit Sub
                     Else
                         DataPath = fbd_Data.SelectedPath
@@ -1128,7 +1128,7 @@ Partial Public Class Main
                     b(SelectedRecord.Index) = SelectedRecord.Selected
                 End While
                 If Not ReadFat() Then
-                    ErrorHandle(6) 'Reading of FAT error
+                    ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                     Exit Sub
                 End If
 
@@ -1178,7 +1178,7 @@ Partial Public Class Main
             BwSaveAs = False
             BW.RunWorkerAsync()
         Catch ex As Exception
-            ErrorHandle(9) ' Unexpected error has occured. Operation aborted!
+            ErrorHandle(UNKNOWN) ' Unexpected error has occured. Operation aborted!
             ExceptionHandle(ex)
         End Try
     End Sub
@@ -1189,15 +1189,15 @@ Partial Public Class Main
 
         Try
             If lv_FAT.SelectedItems.Count = 0 Then
-                ErrorHandle(4) 'None records are selected
+                ErrorHandle(NO_RECORD_SAVEAS) 'None records are selected
                 Exit Sub
             End If
             If lv_FAT.SelectedItems.Count > 1 Then
-                ErrorHandle(5) 'More than one record is selected
+                ErrorHandle(TOO_MANY_RECORDS) 'More than one record is selected
                 Exit Sub
             End If
             If Not IsConnected Then
-                ErrorHandle(1) 'Device is not connected
+                ErrorHandle(NO_DEVICE) 'Device is not connected
                 Exit Sub
             End If
 
@@ -1218,7 +1218,7 @@ Partial Public Class Main
             If lv_FAT.Items(0).Selected And RecordSet(0).StopAddress = "FFFFFF" Then
                 Colapseindex = -lv_FAT.Items.Count
                 If Not ReadFat() Then
-                    ErrorHandle(6) 'Reading of FAT error
+                    ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                     Exit Sub
                 End If
                 Colapseindex += lv_FAT.Items.Count
@@ -1259,7 +1259,7 @@ Partial Public Class Main
             BwSaveAs = True
             BW.RunWorkerAsync()
         Catch ex As Exception
-            ErrorHandle(9) 'Unexpected error has occured!
+            ErrorHandle(UNKNOWN) 'Unexpected error has occured!
             ExceptionHandle(ex)
         End Try
     End Sub
@@ -1652,7 +1652,7 @@ Partial Public Class Main
                             Exit Do
                         End If
                         If Not DataRead(Buffer, Address) Then
-                            ErrorHandle(7)
+                            ErrorHandle(DATA_READ_FAIL)
                             Exit Sub
                         End If
                         ' One entry is 32 bytes, so a full 32768-byte read adds 1024 entries.
@@ -1683,7 +1683,7 @@ Partial Public Class Main
                             LoadedBytes = 0
                         End If
                         If Not DataRead(Buffer, Address, LoadLength * 32) Then
-                            ErrorHandle(7)
+                            ErrorHandle(DATA_READ_FAIL)
                             Exit Sub
                         End If
                         LoadedEntries += LoadLength
@@ -1723,7 +1723,7 @@ Partial Public Class Main
                 End If
             Next
         Catch ex As Exception
-            ErrorHandle(9) ' Unexpected error has occured. Operation aborted!
+            ErrorHandle(UNKNOWN) ' Unexpected error has occured. Operation aborted!
             ExceptionHandle(ex)
         End Try
     End Sub
@@ -1765,7 +1765,7 @@ Partial Public Class Main
             Next
             StatusDownloadingEnd()
         Catch ex As Exception
-            ErrorHandle(9) 'Unexpected error has occured. Operation aborted!
+            ErrorHandle(UNKNOWN) 'Unexpected error has occured. Operation aborted!
             ExceptionHandle(ex)
         End Try
     End Sub
@@ -1969,7 +1969,7 @@ Partial Public Class Main
             ' The FAT is read automatically only for device types ending in "L".
             If Device.Type(Device.Type.Length - 1) = "L" Then
                 If Not ReadFat() Then
-                    ErrorHandle(6) 'Reading of FAT error
+                    ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                     Exit Sub
                 End If
             End If
@@ -1978,7 +1978,7 @@ Partial Public Class Main
 
 
         Catch ex As Exception
-            ErrorHandle(9) 'Unexpected error has occured. Operation aborted!
+            ErrorHandle(UNKNOWN) 'Unexpected error has occured. Operation aborted!
             ExceptionHandle(ex)
         End Try
     End Sub
