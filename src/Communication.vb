@@ -35,29 +35,29 @@ Module Communication
         Return False
     End Function
     ' The FTD driver reports all communication devices connected to the computer
-    ' If there are no FTDI communication devices, the serial number will be empty
+    ' If there are no FTDI communication devices, the description will be empty
     ' Otherwise, the function will return a pressure meter list that could be connected
     Private Function SearchDevices(ByVal Number As Integer, ByRef Index As Integer) As Boolean
-        Dim ListOfSerialNumbers As String
+        Dim DeviceDescription As String
 
         If Number > 0 Then
             For I As Integer = 0 To Number - 1
                 For J As Integer = 1 To NumberOfAttempts
-                    ListOfSerialNumbers = Space(64)
-                    If FTD2XX.GetDeviceString(I, ListOfSerialNumbers) = 0 Then
-                        If Left(ListOfSerialNumbers, 22) = "Evnoren Pressure Meter" Then
+                    DeviceDescription = Space(64)
+                    If FTD2XX.GetDeviceString(I, DeviceDescription) = 0 Then
+                        If Left(DeviceDescription, 22) = "Evnoren Pressure Meter" Then
                             CompanyName = "Evnoren"
                             Index = I
                             Return True
                         End If
-                        ListOfSerialNumbers = Left(ListOfSerialNumbers, 23)
-                        If ListOfSerialNumbers = "CALRALIA Pressure Meter" Then
+                        DeviceDescription = Left(DeviceDescription, 23)
+                        If DeviceDescription = "CALRALIA Pressure Meter" Then
                             CompanyName = "CALRALIA"
                             Index = I
                             Return True
                         End If
-                        ListOfSerialNumbers = Left(ListOfSerialNumbers, 21)
-                        If ListOfSerialNumbers = "MITEZA Pressure Meter" Then
+                        DeviceDescription = Left(DeviceDescription, 21)
+                        If DeviceDescription = "MITEZA Pressure Meter" Then
                             CompanyName = "MITEZA"
                             Index = I
                             Return True

@@ -911,11 +911,11 @@ Partial Public Class Main
     'Device
     ''' <summary>Controlled refresh of FAT and FDT. </summary>
     Private Sub Device_RefreshRecords() Handles mmi_Refresh.Click
-        Dim LoadDataColapse As Integer = 0
-        Dim b() As Boolean
+        Dim DisplayedEntries As Integer = 0
+        Dim WasSelected() As Boolean
         Dim SelectedRecordOrder As System.Collections.IEnumerator
         Dim SelectedRecord As ListViewItem
-        Dim Colapse As Integer
+        Dim AddedRecords As Integer
 
         mmi_Refresh.Enabled = False
         Try
@@ -928,40 +928,40 @@ Partial Public Class Main
             End If
 
             If DisplayedRecord = 0 And RecordSet(0).IsLoaded Then
-                LoadDataColapse = RecordSet(0).NumberOfEntries
+                DisplayedEntries = RecordSet(0).NumberOfEntries
             End If
 
-            ReDim b(lv_FAT.Items.Count - 1)
+            ReDim WasSelected(lv_FAT.Items.Count - 1)
             SelectedRecordOrder = lv_FAT.Items.GetEnumerator()
             While SelectedRecordOrder.MoveNext
                 SelectedRecord = CType(SelectedRecordOrder.Current, ListViewItem)
-                b(SelectedRecord.Index) = SelectedRecord.Selected
+                WasSelected(SelectedRecord.Index) = SelectedRecord.Selected
             End While
 
-            ' Colapse ends as the number of records added by ReadFat. The old selection flags are
-            ' then moved down by that many rows. With 3 items before and 5 after, flags b(0..2) go
-            ' to items 2..4.
-            Colapse = -lv_FAT.Items.Count
+            ' AddedRecords ends as the number of records added by ReadFat. The old selection flags
+            ' are then moved down by that many rows. With 3 items before and 5 after, flags
+            ' WasSelected(0..2) go to items 2..4.
+            AddedRecords = -lv_FAT.Items.Count
             If Not ReadFat() Then
                 ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                 Exit Try
             End If
-            Colapse += lv_FAT.Items.Count
+            AddedRecords += lv_FAT.Items.Count
 
-            For i As Integer = Colapse To lv_FAT.Items.Count - 1
-                lv_FAT.Items.Item(i).Selected = b(i - Colapse)
+            For i As Integer = AddedRecords To lv_FAT.Items.Count - 1
+                lv_FAT.Items.Item(i).Selected = WasSelected(i - AddedRecords)
             Next
 
-            If (LoadDataColapse <> 0) Then
-                ' The record that was at index 0 now sits at index Colapse. It is downloaded again
-                ' only when a displayed, loaded record 0 had its entry count change after the FAT
-                ' was re-read.
-                If Not RecordSet(Colapse).NumberOfEntries = LoadDataColapse Then
+            If (DisplayedEntries <> 0) Then
+                ' The record that was at index 0 now sits at index AddedRecords. It is downloaded
+                ' again only when a displayed, loaded record 0 had its entry count change after the
+                ' FAT was re-read.
+                If Not RecordSet(AddedRecords).NumberOfEntries = DisplayedEntries Then
                     ' BwIndex is always dimensioned one longer than the number of records to load.
                     ' BW_RunWorkerCompleted reads BwIndex(BwRecordsToLoad), and that must stay in
                     ' bounds.
                     ReDim BwIndex(1)
-                    BwIndex(0) = Colapse
+                    BwIndex(0) = AddedRecords
                     BwRecordsToLoad = 1
                     StatusDownloadingInit(BwRecordsToLoad, 1)
                     BwSave = False
@@ -1012,11 +1012,11 @@ Partial Public Class Main
     'Record
     ''' <summary> Load selected records to FDT (show in info table). </summary>
     Private Sub Record_Load() Handles mmi_Load.Click, cm_Load.Click
-        Dim R_StarAddress As Integer
+        Dim ItemIndex As Integer
 
-        Dim Colapse As Boolean = False
-        Dim Colapseindex As Integer
-        Dim b() As Boolean
+        Dim FatReread As Boolean = False
+        Dim AddedRecords As Integer
+        Dim WasSelected() As Boolean
         Dim SelectedRecordOrder As System.Collections.IEnumerator
         Dim SelectedRecord As ListViewItem
 
@@ -1030,14 +1030,14 @@ Partial Public Class Main
                 Exit Sub
             End If
             ' When the first record's stop address reads FFFFFF, the FAT is read again first. The
-            ' record that was first, now at Colapseindex, is then downloaded again even if it is
+            ' record that was first, now at AddedRecords, is then downloaded again even if it is
             ' already loaded.
             If lv_FAT.Items(0).Selected And RecordSet(0).StopAddress = "FFFFFF" Then
-                ReDim b(lv_FAT.Items.Count - 1)
+                ReDim WasSelected(lv_FAT.Items.Count - 1)
                 SelectedRecordOrder = lv_FAT.Items.GetEnumerator()
                 While SelectedRecordOrder.MoveNext
                     SelectedRecord = CType(SelectedRecordOrder.Current, ListViewItem)
-                    b(SelectedRecord.Index) = SelectedRecord.Selected
+                    WasSelected(SelectedRecord.Index) = SelectedRecord.Selected
                 End While
 
                 If Not ReadFat() Then
@@ -1045,13 +1045,13 @@ Partial Public Class Main
                     Exit Sub
                 End If
 
-                ' Colapseindex is the number of rows inserted by ReadFat. The old selection in b
-                ' is moved down by that many rows.
-                Colapseindex = lv_FAT.Items.Count - b.Length
-                For R_StarAddress = Colapseindex To lv_FAT.Items.Count - 1
-                    lv_FAT.Items(R_StarAddress).Selected = b(R_StarAddress - Colapseindex)
+                ' AddedRecords is the number of rows inserted by ReadFat. The old selection in
+                ' WasSelected is moved down by that many rows.
+                AddedRecords = lv_FAT.Items.Count - WasSelected.Length
+                For ItemIndex = AddedRecords To lv_FAT.Items.Count - 1
+                    lv_FAT.Items(ItemIndex).Selected = WasSelected(ItemIndex - AddedRecords)
                 Next
-                Colapse = True
+                FatReread = True
             End If
 
             ReDim BwIndex(lv_FAT.SelectedItems.Count)
@@ -1060,7 +1060,7 @@ Partial Public Class Main
             SelectedRecordOrder = lv_FAT.SelectedItems.GetEnumerator()
             While SelectedRecordOrder.MoveNext
                 SelectedRecord = CType(SelectedRecordOrder.Current, ListViewItem)
-                If Not RecordSet(SelectedRecord.Index).IsLoaded Or ((SelectedRecord.Index = Colapseindex) And (Colapse = True)) Then
+                If Not RecordSet(SelectedRecord.Index).IsLoaded Or ((SelectedRecord.Index = AddedRecords) And (FatReread = True)) Then
                     ' Record is not yet loaded
                     BwIndex.SetValue(SelectedRecord.Index, BwRecordsToLoad)
                     BwRecordsToLoad += 1
@@ -1087,12 +1087,12 @@ Partial Public Class Main
 
     ''' <summary> Saves selected records. </summary>
     Private Sub Record_Save() Handles mmi_Save.Click, cm_Save.Click
-        Dim R_StarAddress As Integer
+        Dim ItemIndex As Integer
         Dim Rec_Path As String
 
-        Dim Colapse As Boolean = False
-        Dim Colapseindex As Integer
-        Dim b() As Boolean
+        Dim FatReread As Boolean = False
+        Dim AddedRecords As Integer
+        Dim WasSelected() As Boolean
         Dim SelectedRecordOrder As System.Collections.IEnumerator
         Dim SelectedRecord As ListViewItem
 
@@ -1120,23 +1120,23 @@ Partial Public Class Main
                 End If
             End If
             If lv_FAT.Items(0).Selected And RecordSet(0).StopAddress = "FFFFFF" Then
-                ReDim b(lv_FAT.Items.Count - 1)
+                ReDim WasSelected(lv_FAT.Items.Count - 1)
 
                 SelectedRecordOrder = lv_FAT.Items.GetEnumerator()
                 While SelectedRecordOrder.MoveNext
                     SelectedRecord = CType(SelectedRecordOrder.Current, ListViewItem)
-                    b(SelectedRecord.Index) = SelectedRecord.Selected
+                    WasSelected(SelectedRecord.Index) = SelectedRecord.Selected
                 End While
                 If Not ReadFat() Then
                     ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                     Exit Sub
                 End If
 
-                Colapseindex = lv_FAT.Items.Count - b.Length
-                For R_StarAddress = Colapseindex To lv_FAT.Items.Count - 1
-                    lv_FAT.Items(R_StarAddress).Selected = b(R_StarAddress - Colapseindex)
+                AddedRecords = lv_FAT.Items.Count - WasSelected.Length
+                For ItemIndex = AddedRecords To lv_FAT.Items.Count - 1
+                    lv_FAT.Items(ItemIndex).Selected = WasSelected(ItemIndex - AddedRecords)
                 Next
-                Colapse = True
+                FatReread = True
             End If
 
             ReDim BwIndex(lv_FAT.SelectedItems.Count)
@@ -1145,7 +1145,7 @@ Partial Public Class Main
             SelectedRecordOrder = lv_FAT.SelectedItems.GetEnumerator()
             While SelectedRecordOrder.MoveNext
                 SelectedRecord = CType(SelectedRecordOrder.Current, ListViewItem)
-                If Not RecordSet(SelectedRecord.Index).IsLoaded Or (SelectedRecord.Index = Colapseindex And Colapse = True) Then
+                If Not RecordSet(SelectedRecord.Index).IsLoaded Or (SelectedRecord.Index = AddedRecords And FatReread = True) Then
                     ' Record is not yet loaded
                     BwIndex.SetValue(SelectedRecord.Index, BwRecordsToLoad)
                     BwRecordsToLoad += 1
@@ -1185,7 +1185,7 @@ Partial Public Class Main
 
     ''' <summary>Save single record as. </summary>
     Private Sub Record_SaveAs() Handles mmi_SaveAs.Click, cm_SaveAs.Click
-        Dim B As Integer
+        Dim RecordIndex As Integer
 
         Try
             If lv_FAT.SelectedItems.Count = 0 Then
@@ -1212,30 +1212,30 @@ Partial Public Class Main
             ' file to it.
             BwPath = sfd_File.FileName
 
-            Dim Colapseindex As Integer
-            Dim Colapse As Boolean = False
+            Dim AddedRecords As Integer
+            Dim FatReread As Boolean = False
 
             If lv_FAT.Items(0).Selected And RecordSet(0).StopAddress = "FFFFFF" Then
-                Colapseindex = -lv_FAT.Items.Count
+                AddedRecords = -lv_FAT.Items.Count
                 If Not ReadFat() Then
                     ErrorHandle(FAT_READ_FAIL) 'Reading of FAT error
                     Exit Sub
                 End If
-                Colapseindex += lv_FAT.Items.Count
-                ' After a FAT re-read, the record that was first is at Colapseindex, which gets
+                AddedRecords += lv_FAT.Items.Count
+                ' After a FAT re-read, the record that was first is at AddedRecords, which gets
                 ' selected so SelectedItems(0) refers to it.
-                If Colapseindex > 0 Then
-                    lv_FAT.Items(Colapseindex).Selected = True
+                If AddedRecords > 0 Then
+                    lv_FAT.Items(AddedRecords).Selected = True
                 End If
-                Colapse = True
+                FatReread = True
             End If
 
             BwRecordsToLoad = 0
-            B = lv_FAT.SelectedItems(0).Index
+            RecordIndex = lv_FAT.SelectedItems(0).Index
             'check if record was import from device
-            If Not RecordSet(B).IsLoaded Or (B = Colapseindex And Colapse = True) Then
+            If Not RecordSet(RecordIndex).IsLoaded Or (RecordIndex = AddedRecords And FatReread = True) Then
                 ReDim BwIndex(1)
-                BwIndex.SetValue(B, BwRecordsToLoad)
+                BwIndex.SetValue(RecordIndex, BwRecordsToLoad)
                 BwRecordsToLoad += 1
             Else
                 If Not File.Exists(BwPath) Then
@@ -1243,10 +1243,10 @@ Partial Public Class Main
                 End If
 
                 Using SW As New StreamWriter(BwPath, False, Encoding.Unicode)
-                    SW.Write(Create_string(B))
+                    SW.Write(Create_string(RecordIndex))
                 End Using
 
-                lv_FAT.Items(B).Selected = False
+                lv_FAT.Items(RecordIndex).Selected = False
             End If
 
             If BwRecordsToLoad = 0 Then
@@ -1624,7 +1624,7 @@ Partial Public Class Main
         Dim Index As Integer
         Dim Address As String
         Dim LoadedEntries As Integer
-        Dim LoadedBytes As Integer
+        Dim EntriesToRead As Integer
         Dim LoadLength As Integer
 
         Try
@@ -1669,18 +1669,17 @@ Partial Public Class Main
                     BwItemsToLoad = RecordSet(Index).NumberOfEntries
                     BW.ReportProgress(0, True)
                     LoadedEntries = 0
-                    ' LoadedBytes counts entries that are still to read, not bytes.
-                    LoadedBytes = BwItemsToLoad
+                    EntriesToRead = BwItemsToLoad
                     Do
                         ' Other records are read in chunks of at most 1024 entries (32768 bytes).
                         ' For example, 2500 entries are read as 1024, 1024 and 452, and the
                         ' address moves 32768 on after each chunk that is not the last.
-                        If LoadedBytes > 1024 Then
+                        If EntriesToRead > 1024 Then
                             LoadLength = 1024
-                            LoadedBytes -= 1024
+                            EntriesToRead -= 1024
                         Else
-                            LoadLength = LoadedBytes
-                            LoadedBytes = 0
+                            LoadLength = EntriesToRead
+                            EntriesToRead = 0
                         End If
                         If Not DataRead(Buffer, Address, LoadLength * 32) Then
                             ErrorHandle(DATA_READ_FAIL)
@@ -1689,10 +1688,10 @@ Partial Public Class Main
                         LoadedEntries += LoadLength
                         BW.ReportProgress(LoadedEntries, True)
                         RecordSet(Index).LoadEntries(Buffer, LoadLength * 32)
-                        If LoadedBytes > 0 Then
+                        If EntriesToRead > 0 Then
                             Address = Hex(Convert.ToInt32(Address, 16) + 32768).PadLeft(6, "0"c)
                         End If
-                    Loop Until LoadedBytes = 0
+                    Loop Until EntriesToRead = 0
                 End If
                 RecordSet(Index).SetLoaded(True)
                 ' UserState False marks a finished record, with the progress value carrying its
