@@ -242,7 +242,7 @@ Module Communication
     ''' bytes written. The transfer stops at 32768 bytes, 3000 ms or 250 ms idle. It is accepted
     ''' only when the count is a multiple of 32, for example 4096 bytes as 128 blocks of 32.
     ''' </summary>
-    Private Function WriteReadDataBytes(ByVal Handle As Integer, ByRef DataBytes() As Byte, ByVal DataAddress As String)
+    Private Function WriteReadDataBytes(ByVal Handle As Integer, ByRef DataBytes() As Byte, ByVal DataAddress As String) As Boolean
         Dim BytesToRead, BytesRead, BytesWritten, TimeOut, LastBytesToRead, IdleTime As Integer
 
         For I As Integer = 1 To NumberOfAttempts
@@ -288,7 +288,7 @@ Module Communication
     ''' Same exchange, but it stops at DataBytesLength and accepts any count at least that large.
     ''' The array then holds every queued byte, which can be more than requested.
     ''' </summary>
-    Private Function WriteReadDataBytes(ByVal Handle As Integer, ByRef DataBytes() As Byte, ByVal DataAddress As String, ByVal DataBytesLength As Integer)
+    Private Function WriteReadDataBytes(ByVal Handle As Integer, ByRef DataBytes() As Byte, ByVal DataAddress As String, ByVal DataBytesLength As Integer) As Boolean
         Dim BytesToRead, BytesRead, BytesWritten, TimeOut, LastBytesToRead, IdleTime As Integer
 
         For I As Integer = 1 To NumberOfAttempts

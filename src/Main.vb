@@ -221,8 +221,6 @@ Partial Public Class Main
                         Secondary2.Width = 120 * DPI
                     Case Else
                         Secondary1.Width = 0
-                        Secondary1.Width = 0
-                        Secondary2.Width = 0
                         Secondary2.Width = 0
                 End Select
                 Exit Sub
@@ -1619,7 +1617,6 @@ Partial Public Class Main
     ''' <summary>Load data from device and optionaly save to file.</summary>
     Private Sub BW_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BW.DoWork
         Dim Buffer As Byte() = New Byte(31) {}
-        Dim Buffer_transmit As Byte() = New Byte(31) {}
         Dim i As Integer
         Dim Index As Integer
         Dim Address As String
@@ -1877,9 +1874,9 @@ Partial Public Class Main
     Private Sub ChangeLanguage(ByVal Index As Integer)
         ' Index 0 is Czech, 1 English and 2 German. This does not match the menu order, and the
         ' same number is stored in the settings file.
-        mmi_Czech.Checked = IIf(Index = 0, True, False)
-        mmi_English.Checked = IIf(Index = 1, True, False)
-        mmi_German.Checked = IIf(Index = 2, True, False)
+        mmi_Czech.Checked = (Index = 0)
+        mmi_English.Checked = (Index = 1)
+        mmi_German.Checked = (Index = 2)
 
         LanguageIndex = Index
         ApplyLanguage()
