@@ -500,23 +500,23 @@ Partial Public Class Main
 
 
     Private Function Create_string(ByVal Index As Integer) As String
-        Dim stra As New StringBuilder
+        Dim Csv As New StringBuilder
         Dim rec As Record = RecordSet(Index)
 
         'header
         If mmi_Simple.Checked Then
-            stra.Append(Language.H_Date & vbTab & Language.H_Temperature & vbTab & Language.H_Pressure & " [" & rec.Unit & "]")
+            Csv.Append(Language.H_Date & vbTab & Language.H_Temperature & vbTab & Language.H_Pressure & " [" & rec.Unit & "]")
             Select Case rec.ChosenFunction
                 Case 1
                     ' In the simple view, the header units for functions 1 to 3 come from the
                     ' first entry, so a header for these functions needs at least one entry.
-                    stra.AppendLine(vbTab & Language.H_Max & " [" & rec.EntrySet(0).Unit1 & "]" & vbTab & Language.H_Min & " [" & rec.EntrySet(0).Unit2 & "]")
+                    Csv.AppendLine(vbTab & Language.H_Max & " [" & rec.EntrySet(0).Unit1 & "]" & vbTab & Language.H_Min & " [" & rec.EntrySet(0).Unit2 & "]")
                 Case 2
-                    stra.AppendLine(vbTab & Language.H_Leakage & " [" & rec.EntrySet(0).Unit1 & "]")
+                    Csv.AppendLine(vbTab & Language.H_Leakage & " [" & rec.EntrySet(0).Unit1 & "]")
                 Case 3
-                    stra.AppendLine(vbTab & Language.H_Speed & " [" & rec.EntrySet(0).Unit1 & "]" & vbTab & Language.H_Flow & " [" & rec.EntrySet(0).Unit2 & "]")
+                    Csv.AppendLine(vbTab & Language.H_Speed & " [" & rec.EntrySet(0).Unit1 & "]" & vbTab & Language.H_Flow & " [" & rec.EntrySet(0).Unit2 & "]")
                 Case Else
-                    stra.AppendLine()
+                    Csv.AppendLine()
             End Select
 
             'data
@@ -524,50 +524,50 @@ Partial Public Class Main
                 ' Numbers use the current culture's decimal separator, so the same record saves
                 ' differently under different regional settings. Temperature always has one
                 ' decimal.
-                stra.Append(ent.DateTime & vbTab & ent.Temperature.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Pressure.ToString("F" & rec.Format, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
+                Csv.Append(ent.DateTime & vbTab & ent.Temperature.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Pressure.ToString("F" & rec.Format, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
                 Select Case rec.ChosenFunction
                     Case 1
-                        stra.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
+                        Csv.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
                     Case 2
-                        stra.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
+                        Csv.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
                     Case 3
                         ' Speed is always written with one decimal. The other secondary values
                         ' follow the record's Format1 or Format2.
-                        stra.AppendLine(vbTab & ent.Secondary1.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
+                        Csv.AppendLine(vbTab & ent.Secondary1.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat))
                     Case Else
-                        stra.AppendLine()
+                        Csv.AppendLine()
                 End Select
             Next
         Else
-            stra.Append(Language.H_Indication & vbTab & Language.H_Date & vbTab & Language.H_Temperature & vbTab & Language.H_Pressure & vbTab & Language.H_Unit)
+            Csv.Append(Language.H_Indication & vbTab & Language.H_Date & vbTab & Language.H_Temperature & vbTab & Language.H_Pressure & vbTab & Language.H_Unit)
             Select Case rec.ChosenFunction
                 Case 1
-                    stra.AppendLine(vbTab & Language.H_Max & vbTab & Language.H_Unit & vbTab & Language.H_Min & vbTab & Language.H_Unit)
+                    Csv.AppendLine(vbTab & Language.H_Max & vbTab & Language.H_Unit & vbTab & Language.H_Min & vbTab & Language.H_Unit)
                 Case 2
-                    stra.AppendLine(vbTab & Language.H_Leakage & vbTab & Language.H_Unit)
+                    Csv.AppendLine(vbTab & Language.H_Leakage & vbTab & Language.H_Unit)
                 Case 3
-                    stra.AppendLine(vbTab & Language.H_Speed & vbTab & Language.H_Unit & vbTab & Language.H_Flow & vbTab & Language.H_Unit)
+                    Csv.AppendLine(vbTab & Language.H_Speed & vbTab & Language.H_Unit & vbTab & Language.H_Flow & vbTab & Language.H_Unit)
                 Case Else
-                    stra.AppendLine()
+                    Csv.AppendLine()
             End Select
 
             'data
             For Each ent As Entry In rec.EntrySet
-                stra.Append(ent.Indication & vbTab & ent.DateTime & vbTab & ent.Temperature.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Pressure.ToString("F" & rec.Format, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit)
+                Csv.Append(ent.Indication & vbTab & ent.DateTime & vbTab & ent.Temperature.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Pressure.ToString("F" & rec.Format, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit)
                 Select Case rec.ChosenFunction
                     Case 1
-                        stra.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit1 & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit2)
+                        Csv.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit1 & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit2)
                     Case 2
-                        stra.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit1)
+                        Csv.AppendLine(vbTab & ent.Secondary1.ToString("F" & rec.Format1, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit1)
                     Case 3
-                        stra.AppendLine(vbTab & ent.Secondary1.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit1 & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit2)
+                        Csv.AppendLine(vbTab & ent.Secondary1.ToString("F1", System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit1 & vbTab & ent.Secondary2.ToString("F" & rec.Format2, System.Globalization.CultureInfo.CurrentCulture.NumberFormat) & vbTab & ent.Unit2)
                     Case Else
-                        stra.AppendLine()
+                        Csv.AppendLine()
                 End Select
             Next
         End If
 
-        Return stra.ToString
+        Return Csv.ToString
     End Function
 #End Region
 
@@ -1997,9 +1997,9 @@ Partial Public Class Main
     End Sub
 
     Private Function ReadFat() As Boolean
-        Dim EntryCount As Integer
+        Dim ItemCount As Integer
         Dim Address As String = ""
-        EntryCount = lv_FAT.Items.Count
+        ItemCount = lv_FAT.Items.Count
         Dim Buffer(16) As Byte
         If Not FatRead(Buffer, Address) Then
             Return False
@@ -2015,18 +2015,18 @@ Partial Public Class Main
             LoadRecords(Buffer)
             ' If the record count did not grow, no items are added, and the list keeps its
             ' existing entries and order.
-            If RecordSet.Count <= EntryCount Then
+            If RecordSet.Count <= ItemCount Then
                 Return True
             Else
                 If DisplayedRecord <> 1603 Then
                     ' New items shift every existing item down by the number added. For example, 5
                     ' items before and 7 after moves displayed record 2 to index 4.
-                    DisplayedRecord += RecordSet.Count - EntryCount
+                    DisplayedRecord += RecordSet.Count - ItemCount
                 End If
                 ' New records are inserted at the top, last one first, so that lv_FAT item i keeps
                 ' matching RecordSet(i) after LoadRecords. Callers depend on that index match
                 ' everywhere.
-                For i As Integer = RecordSet.Count - EntryCount - 1 To 0 Step -1
+                For i As Integer = RecordSet.Count - ItemCount - 1 To 0 Step -1
                     lv_FAT.Items.Insert(0, New ListViewItem(RecordSet.Item(i).Name, 0))
                     lv_FAT.Items(0).ForeColor = Color.Gray
                 Next

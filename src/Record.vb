@@ -119,21 +119,21 @@ Public Class Record
     ''' </summary>
     Private Function FormatedValue(Format As Char, Value As Double) As String
 
-        Dim String1 As String
+        Dim ValueText As String
         Dim MinLength As Integer
-        String1 = Value.ToString("F" + Format, System.Globalization.CultureInfo.CurrentCulture.NumberFormat)
+        ValueText = Value.ToString("F" + Format, System.Globalization.CultureInfo.CurrentCulture.NumberFormat)
         MinLength = 4
-        If String1.Contains(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator) Then
+        If ValueText.Contains(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator) Then
             MinLength += 1
         End If
-        For i As Integer = (MinLength - String1.Length) * 2 To 0 Step -1
-            String1 = " " + String1
+        For i As Integer = (MinLength - ValueText.Length) * 2 To 0 Step -1
+            ValueText = " " + ValueText
         Next i
         ' A negative value gets one extra space only when a nonzero digit is shown.
-        If Value < 0 And (String1.Contains("1") Or String1.Contains("2") Or String1.Contains("3") Or String1.Contains("4") Or String1.Contains("5") Or String1.Contains("6") Or String1.Contains("7") Or String1.Contains("8") Or String1.Contains("9")) Then
-            String1 = " " + String1
+        If Value < 0 And (ValueText.Contains("1") Or ValueText.Contains("2") Or ValueText.Contains("3") Or ValueText.Contains("4") Or ValueText.Contains("5") Or ValueText.Contains("6") Or ValueText.Contains("7") Or ValueText.Contains("8") Or ValueText.Contains("9")) Then
+            ValueText = " " + ValueText
         End If
-        FormatedValue = String1
+        FormatedValue = ValueText
 
     End Function
     Public Sub New(ByRef X() As Byte)
