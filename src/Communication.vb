@@ -50,14 +50,12 @@ Module Communication
                             Index = I
                             Return True
                         End If
-                        DeviceDescription = Left(DeviceDescription, 23)
-                        If DeviceDescription = "CALRALIA Pressure Meter" Then
+                        If Left(DeviceDescription, 23) = "CALRALIA Pressure Meter" Then
                             CompanyName = "CALRALIA"
                             Index = I
                             Return True
                         End If
-                        DeviceDescription = Left(DeviceDescription, 21)
-                        If DeviceDescription = "MITEZA Pressure Meter" Then
+                        If Left(DeviceDescription, 21) = "MITEZA Pressure Meter" Then
                             CompanyName = "MITEZA"
                             Index = I
                             Return True
